@@ -7,10 +7,7 @@ Public Class clsST
         Dim xCmd As Common.DbCommand = cnn.CreateCommand
         xCmd.Transaction = ta
         xCmd.CommandText = "SELECT STID FROM ST WHERE STHTaxID=@STHTaxID"
-        Dim xPar As Common.DbParameter = xCmd.CreateParameter
-        xPar.ParameterName = "@STHTaxID"
-        xPar.Value = strSTHTaxID
-        xCmd.Parameters.Add(xPar)
+        clsTax.AddParameter(xCmd, "@STHTaxID", strSTHTaxID)
 
         Dim objSTID As Object = xCmd.ExecuteScalar
         If objSTID Is Nothing OrElse IsDBNull(objSTID) Then

@@ -38,7 +38,7 @@ Public Class clsTax
     ''' Parameters are added in the order of the SQL text, so that positional binding (OleDb)
     ''' and named binding both serve.
     ''' </summary>
-    Private Shared Sub AddParameter(xCmd As Common.DbCommand, strName As String, objValue As Object)
+    Friend Shared Sub AddParameter(xCmd As Common.DbCommand, strName As String, objValue As Object)
         Dim xPar As Common.DbParameter = xCmd.CreateParameter
         xPar.ParameterName = strName
         xPar.Value = objValue
