@@ -29,6 +29,7 @@ Public Class clsUpd
             'Prüfung ob die aktuelle DB 4.41.xxx ist.
             If Not CheckDBVersion() Then
                 MsgBox("Die aktuelle SteriBase-Datenbank hat nicht die passende Version für dieses Update!" & vbCrLf & "Erforderlich ist 4.41.xxx")
+                cnn.Close()
                 Return False
             End If
 
@@ -58,6 +59,7 @@ Public Class clsUpd
                 MsgBox("Die Liste der nicht gefundenen relevanten Stoffe wurde in die Zwischenablage kopiert und in die Datei " & strBackupPath & " geschrieben.", MsgBoxStyle.Critical)
 
                 Process.Start("notepad.exe", Chr(34) & strBackupPath & Chr(34))
+                cnn.Close()
                 Return False
             End If
 
@@ -192,6 +194,7 @@ Public Class clsUpd
         Catch ex As Exception
             ' ta is non-Nothing only between BeginTransaction and Commit.
             If ta IsNot Nothing Then ta.Rollback()
+            cnn.Close()
             MsgBox(ex.ToString)
             Return False
         End Try
@@ -203,14 +206,14 @@ Public Class clsUpd
     ''' </summary>
     Public Function SetBotendienstPauschale290() As Boolean
         Try
-            Dim xKey As Microsoft.Win32.RegistryKey
-            xKey = My.Computer.Registry.LocalMachine.CreateSubKey("SOFTWARE\Wow6432Node\IXLARO\SteriBase\Hack", True)
-            xKey.SetValue("BotendienstPauschale", "2.90")
-            ' Reading the value back means success only when the stored text really is "2.90".
-            If xKey.GetValue("BotendienstPauschale") = "2.90" Then
-                Return True
-            End If
-            Return False
+            Using xKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.CreateSubKey("SOFTWARE\Wow6432Node\IXLARO\SteriBase\Hack", True)
+                xKey.SetValue("BotendienstPauschale", "2.90")
+                ' Reading the value back means success only when the stored text really is "2.90".
+                If xKey.GetValue("BotendienstPauschale") = "2.90" Then
+                    Return True
+                End If
+                Return False
+            End Using
         Catch ex As Exception
             MsgBox(ex.ToString)
             Return False

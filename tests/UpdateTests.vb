@@ -60,6 +60,22 @@ Public Class UpdateTests
     <Fact>
     Public Sub SetBotendienstPauschale290_WritesTheFee()
         Assert.True(New clsUpd().SetBotendienstPauschale290())
+        ' Mono's registry writes a key's file when the key is closed.
+        Assert.Contains(">2.90<", IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH"),
+                                                                      "LocalMachine/software/wow6432node/ixlaro/steribase/hack/values.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub RunUpdate_ClosesConnectionOnWrongVersion()
+        cnn.Open()
+        Query("UPDATE DBInfo SET DBVer='4.40.001'")
+        cnn.Close()
+        ' Closes the version message.
+        Using tmrOK As New Windows.Forms.Timer With {.Interval = 500, .Enabled = True}
+            AddHandler tmrOK.Tick, Sub() Windows.Forms.Application.OpenForms(0).Close()
+            Assert.False(New clsUpd With {.cnn = cnn}.RunUpdate())
+        End Using
+        Assert.Equal(ConnectionState.Closed, cnn.State)
     End Sub
 
     <Theory>
