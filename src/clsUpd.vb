@@ -14,7 +14,7 @@ Public Class clsUpd
     Public Function RunUpdate() As Boolean
         Dim ta As Common.DbTransaction = Nothing
         Dim xCmd As Common.DbCommand
-        Dim strBackupPath As String = ""
+        Dim strFilePath As String = ""
         Dim strSQL As String = ""
 
         Try
@@ -52,13 +52,13 @@ Public Class clsUpd
                 MsgBox("Nicht gefunden werden konnte:" & vbCrLf &
                        strMissingSTList, MsgBoxStyle.Critical)
                 My.Computer.Clipboard.SetText("Fehlende Stoffe für HT-2020-03:" & vbCrLf & strMissingSTList)
-                strBackupPath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
+                strFilePath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
                 My.Application.Info.AssemblyName & "-Fehlende-Stoffe.txt")
-                My.Computer.FileSystem.WriteAllText(strBackupPath,
+                My.Computer.FileSystem.WriteAllText(strFilePath,
                                              "Fehlende Stoffe:" & vbCrLf & strMissingSTList, False)
-                MsgBox("Die Liste der nicht gefundenen relevanten Stoffe wurde in die Zwischenablage kopiert und in die Datei " & strBackupPath & " geschrieben.", MsgBoxStyle.Critical)
+                MsgBox("Die Liste der nicht gefundenen relevanten Stoffe wurde in die Zwischenablage kopiert und in die Datei " & strFilePath & " geschrieben.", MsgBoxStyle.Critical)
 
-                Process.Start("notepad.exe", Chr(34) & strBackupPath & Chr(34))
+                Process.Start("notepad.exe", Chr(34) & strFilePath & Chr(34))
                 cnn.Close()
                 Return False
             End If
@@ -70,21 +70,21 @@ Public Class clsUpd
             dtTaxTypSTCond.TableName = "TaxTypSTCond"
             ' The backup is written before the transaction starts and stays when the update later
             ' fails; runs within the same minute share one file name.
-            strBackupPath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
+            strFilePath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
                 My.Application.Info.AssemblyName & "-Backup-TaxTypSTCond-" & Now.ToString("yyyy-MM-dd-HH-mm") & ".xml")
-            dtTaxTypSTCond.WriteXml(strBackupPath, XmlWriteMode.IgnoreSchema)
+            dtTaxTypSTCond.WriteXml(strFilePath, XmlWriteMode.IgnoreSchema)
 
             ta = cnn.BeginTransaction
             Dim xDoc As Xml.XmlDocument = LoadTaxTypSTCondXmlDoc()
             For Each xNode As Xml.XmlNode In xDoc.DocumentElement.ChildNodes
                 ' A malformed or absent element throws here, inside the transaction, and the Catch
                 ' rolls back every rule written so far.
-                Dim lngTaxTypID As Integer = Integer.Parse(xNode.SelectSingleNode("TaxTypID").InnerText)
+                Dim intTaxTypID As Integer = Integer.Parse(xNode.SelectSingleNode("TaxTypID").InnerText)
                 Dim intSTID As Integer = clsST.GetSTIDFromSTHTaxID(cnn, xNode.SelectSingleNode("STHTaxID").InnerText, ta)
                 ' The invariant culture reads "0.5" as 0.5 even under a German locale, where the
                 ' comma is the decimal separator.
                 Dim dblRabFakt As Double = Double.Parse(xNode.SelectSingleNode("RabFakt").InnerText, System.Globalization.CultureInfo.InvariantCulture)
-                clsTax.InsertTaxTypSTCondMatrix(cnn, lngTaxTypID, intSTID, dblRabFakt, True, ta)
+                clsTax.InsertTaxTypSTCondMatrix(cnn, intTaxTypID, intSTID, dblRabFakt, True, ta)
             Next
 
             'default rule erzeugen
@@ -116,58 +116,58 @@ Public Class clsUpd
                 strResult = "Check-Liste User-TaxTypen mit Rabattmatrix für die betreffenden Stoffe" & vbCrLf &
                     "TaxTypID" & vbTab & "TaxTypBez" & vbTab & "STBezINN" & vbCrLf & strResult
 
-                strBackupPath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
+                strFilePath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
                                         My.Application.Info.AssemblyName &
                                         "-User-TaxTyp-CheckList.txt")
-                My.Computer.FileSystem.WriteAllText(strBackupPath, strResult, False)
+                My.Computer.FileSystem.WriteAllText(strFilePath, strResult, False)
 
-                Process.Start("notepad.exe", Chr(34) & strBackupPath & Chr(34))
+                Process.Start("notepad.exe", Chr(34) & strFilePath & Chr(34))
             End If
 
 
             'Der Vollständigkeit halber wird noch die ST bei ZirABev und Mvasi angepasst.
             'Diese ist bei diesen Produkten falsch hinterlegt, welches in der DB 4.41.001/HF zum Problem führen kann
-            Dim intSTID2 As Integer = clsST.GetSTIDFromSTHTaxID(cnn, "Bevacizumab (bs-3)", Nothing)
+            Dim intNewSTID As Integer = clsST.GetSTIDFromSTHTaxID(cnn, "Bevacizumab (bs-3)", Nothing)
             ' A lookup that gives no positive ST ID skips the reassignment.
-            If intSTID2 > 0 Then
+            If intNewSTID > 0 Then
                 ' A new command is needed because xCmd is still bound to the committed
                 ' transaction; these updates run without a transaction.
                 xCmd = cnn.CreateCommand
-                strSQL = "UPDATE Art SET ArtST=" & intSTID2.ToString & " WHERE ArtPZN IN(16628396,16628404)"
+                strSQL = "UPDATE Art SET ArtST=" & intNewSTID.ToString & " WHERE ArtPZN IN(16628396,16628404)"
                 xCmd.CommandText = strSQL
                 xCmd.ExecuteNonQuery()
                 ' ArtLager rows are matched through Art by PZN, not by their current ArtST.
-                strSQL = "UPDATE ArtLager SET ArtST=" & intSTID2.ToString & " WHERE ArtID IN(SELECT ArtID FROM Art WHERE ArtPZN IN(16628396,16628404))"
+                strSQL = "UPDATE ArtLager SET ArtST=" & intNewSTID.ToString & " WHERE ArtID IN(SELECT ArtID FROM Art WHERE ArtPZN IN(16628396,16628404))"
                 xCmd.CommandText = strSQL
                 xCmd.ExecuteNonQuery()
             End If
 
             'Beim Rituximab (bs-1) ist nun auch eine ST (...-1 bis ...-3) vorhanden. bis hierhin wurde der bs-1 unrichtigerweise nicht immer allen Rituximab zugeordnet
-            intSTID2 = clsST.GetSTIDFromSTHTaxID(cnn, "Rituximab (bs-1)", Nothing)
-            If intSTID2 > 0 Then
+            intNewSTID = clsST.GetSTIDFromSTHTaxID(cnn, "Rituximab (bs-1)", Nothing)
+            If intNewSTID > 0 Then
                 xCmd = cnn.CreateCommand
-                strSQL = "UPDATE Art SET ArtST=" & intSTID2.ToString & " WHERE ArtPZN IN(15658107,15658099)"
+                strSQL = "UPDATE Art SET ArtST=" & intNewSTID.ToString & " WHERE ArtPZN IN(15658107,15658099)"
                 xCmd.CommandText = strSQL
                 xCmd.ExecuteNonQuery()
-                strSQL = "UPDATE ArtLager SET ArtST=" & intSTID2.ToString & " WHERE ArtID IN(SELECT ArtID FROM Art WHERE ArtPZN IN(15658107,15658099))"
+                strSQL = "UPDATE ArtLager SET ArtST=" & intNewSTID.ToString & " WHERE ArtID IN(SELECT ArtID FROM Art WHERE ArtPZN IN(15658107,15658099))"
                 xCmd.CommandText = strSQL
                 xCmd.ExecuteNonQuery()
             End If
 
             'Anpassung HT gemäß Meinung der DAV - Bevacizumab (BS-2)
             Dim strMsg As String = ""
-            Dim intSTID3 As Integer = clsST.GetSTIDFromSTHTaxID(cnn, "Bevacizumab (bs-1)", Nothing)
+            Dim intExpectedSTID As Integer = clsST.GetSTIDFromSTHTaxID(cnn, "Bevacizumab (bs-1)", Nothing)
             xCmd = cnn.CreateCommand
-            strSQL = "SELECT COUNT(*) FROM Art WHERE ArtST<>" & intSTID3.ToString & " AND ArtPZN IN(16517030, 16517047)" '16517030 / MVASI EU - 25 ml - 16517047 / MVASI EU - 100 ml -- für den Wirkstoff Bevacizumab (bs-2)
+            strSQL = "SELECT COUNT(*) FROM Art WHERE ArtST<>" & intExpectedSTID.ToString & " AND ArtPZN IN(16517030, 16517047)" '16517030 / MVASI EU - 25 ml - 16517047 / MVASI EU - 100 ml -- für den Wirkstoff Bevacizumab (bs-2)
             xCmd.CommandText = strSQL
             ' Only reports a wrong assignment; these products are not changed here.
             If xCmd.ExecuteScalar > 0 Then
                 strMsg &= "Falsche Wirkstoffzuordnung für MVASI(R) gefunden. Bevacizumab (bs-1) ist für SteriBase vorgesehen."
             End If
 
-            intSTID3 = clsST.GetSTIDFromSTHTaxID(cnn, "Bevacizumab (bs-2)", Nothing)
+            intExpectedSTID = clsST.GetSTIDFromSTHTaxID(cnn, "Bevacizumab (bs-2)", Nothing)
             xCmd = cnn.CreateCommand
-            strSQL = "SELECT COUNT(*) FROM Art WHERE ArtST<>" & intSTID3.ToString & " AND ArtPZN IN(15657444, 16818889, 15657450, 16818895)" '15657444 / 8800588 / ZIRABEV EU - 4 ml und 8800588 ZIRABEV Inj Lsg 4 ml - die anderen -vom Bevacizumab (bs-3) dann ohne 8..
+            strSQL = "SELECT COUNT(*) FROM Art WHERE ArtST<>" & intExpectedSTID.ToString & " AND ArtPZN IN(15657444, 16818889, 15657450, 16818895)" '15657444 / 8800588 / ZIRABEV EU - 4 ml und 8800588 ZIRABEV Inj Lsg 4 ml - die anderen -vom Bevacizumab (bs-3) dann ohne 8..
             xCmd.CommandText = strSQL
             If xCmd.ExecuteScalar > 0 Then
                 strMsg &= "Falsche Wirkstoffzuordnung für ZIRABEV(R) gefunden. Bevacizumab (bs-2) ist für SteriBase vorgesehen."
@@ -176,11 +176,11 @@ Public Class clsUpd
             If Not String.IsNullOrEmpty(strMsg) Then
                 MsgBox(strMsg, MsgBoxStyle.Exclamation)
 
-                strBackupPath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
+                strFilePath = IO.Path.Combine(IO.Path.GetDirectoryName(cnn.DataSource), _
                                 My.Application.Info.AssemblyName & "-Zirabev-Mvasi-CheckList.txt")
-                My.Computer.FileSystem.WriteAllText(strBackupPath, "Bitte korrigieren!" & vbCrLf & strMsg, False)
+                My.Computer.FileSystem.WriteAllText(strFilePath, "Bitte korrigieren!" & vbCrLf & strMsg, False)
 
-                Process.Start("notepad.exe", Chr(34) & strBackupPath & Chr(34))
+                Process.Start("notepad.exe", Chr(34) & strFilePath & Chr(34))
             End If
 
             'Botendienstpauschale erhöhen
