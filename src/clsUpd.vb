@@ -36,7 +36,6 @@ Public Class clsUpd
 
             'Check ob alle relevanten Stoffe über ihre INN-ID existieren
             Dim strMissingSTList As String = ""
-            strMissingSTList = ""
 
             ' Every STHTaxID in the resource must match exactly one ST row before anything is
             ' written, so each rule later resolves to one substance.
@@ -247,12 +246,12 @@ Public Class clsUpd
         Return xDoc
     End Function
 
-    Public Function GetSTIDList(Optional ta As Common.DbTransaction = Nothing)
+    Public Function GetSTIDList(Optional ta As Common.DbTransaction = Nothing) As List(Of Integer)
         Dim xDoc As Xml.XmlDocument = LoadTaxTypSTCondXmlDoc()
         Dim lstID As New List(Of Integer)
         For Each xNode As Xml.XmlNode In xDoc.DocumentElement.ChildNodes
             ' Order follows the resource, and duplicates are kept.
-            Dim intSTID As Integer = Integer.Parse(CStr(clsST.GetSTIDFromSTHTaxID(cnn, xNode.SelectSingleNode("STHTaxID").InnerText, ta)))
+            Dim intSTID As Integer = clsST.GetSTIDFromSTHTaxID(cnn, xNode.SelectSingleNode("STHTaxID").InnerText, ta)
             lstID.Add(intSTID)
         Next
 
@@ -335,7 +334,7 @@ Public Class clsUpd
         Dim strSQL As String = ""
 
 
-        Dim lstSTID As List(Of Integer) = CType(GetSTIDList(ta), List(Of Integer))
+        Dim lstSTID As List(Of Integer) = GetSTIDList(ta)
         For Each intSTID As Integer In lstSTID
             strSQL &= intSTID.ToString & ","
         Next
